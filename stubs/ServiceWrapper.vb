@@ -2,8 +2,6 @@
 ' which no registry serves. The service's work is done in process, and its state (connected apps,
 ' their messages, the log, the global socket info) is shared by every ServiceWrapper of the process,
 ' as one service serves all its clients.
-Imports LorroZo.WCFServices.MarshallerObjects
-
 Namespace qssnetwcfserviceswrapper
 
     Public Class ServiceWrapper
