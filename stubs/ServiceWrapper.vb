@@ -119,13 +119,8 @@ Namespace qssnetwcfserviceswrapper
         End Function
 
         Public Function GetUsersec(ByVal appToken As String, ByVal usersecKey As String) As String
-            Dim info As GlobalSocketInfo = InfoFor(appToken)
-            If info.UsersecInfoTable IsNot Nothing Then
-                For Each entry In info.UsersecInfoTable
-                    If String.Equals(entry.UsersecKey, usersecKey, StringComparison.OrdinalIgnoreCase) Then Return entry.UsersecVal
-                Next
-            End If
-            Return String.Empty
+            Dim entry As UsersecInfo = InfoFor(appToken).UsersecInfoTable?.FirstOrDefault(Function(us) String.Equals(us.UsersecKey, usersecKey, StringComparison.OrdinalIgnoreCase))
+            Return If(entry?.UsersecVal, String.Empty)
         End Function
 
         Public Function GetAttachmentSuperUser(ByVal appToken As String) As Boolean
@@ -153,10 +148,7 @@ Namespace qssnetwcfserviceswrapper
             If String.IsNullOrEmpty(info.StartSentinel) OrElse String.IsNullOrEmpty(info.EndSentinel) Then
                 Throw New InvalidOperationException("The global socket info has no sentinels.")
             End If
-            Dim server As ServerInfo = Nothing
-            If info.ServerInfoTable IsNot Nothing Then
-                server = info.ServerInfoTable.FirstOrDefault(Function(si) si.ServerType = serverType AndAlso si.ServerName = serverName)
-            End If
+            Dim server As ServerInfo = info.ServerInfoTable?.FirstOrDefault(Function(si) si.ServerType = serverType AndAlso si.ServerName = serverName)
             If server Is Nothing Then Throw New ArgumentException("The ServerInfoTable has no server of type " & serverType & " named " & serverName & ".")
 
             Dim client As New TcpClient(server.ServerIP, CInt(server.ServerPort))

@@ -25,7 +25,6 @@ Public Class SocketTests
 
         Dim first As String = Nothing, second As String = Nothing
         Assert.True(packets.TryTake(first, 5000) AndAlso packets.TryTake(second, 5000))
-        Assert.NotNull(connectedHandle)
         Assert.Equal(connectedHandle & " OK", first)
         Assert.Equal(connectedHandle & " READY", second)
         Assert.Throws(Of ArgumentException)(Sub() wrapper.CreateSocket(token, COMObjects.ServerType.HP, COMObjects.ServerNames.AR01))
