@@ -14,10 +14,8 @@ Partial Public Class COMObjects
     End Function
 
     Friend Shared Function MarshallSocketInfoToWrapper(ByVal info As GlobalSocketInfo) As MarshallerObjects.GlobalSocketInfo
-        ' On Error Resume Next skips any failing statement and carries on. If info is Nothing,
-        ' every copy fails and a partly filled object comes back instead of an error.
-        On Error Resume Next
-
+        ' A failing copy, such as info being Nothing, raises an error to the caller, so no partly
+        ' filled object reaches the service.
         Dim RetObject As New MarshallerObjects.GlobalSocketInfo
 
         With RetObject
@@ -54,8 +52,7 @@ Partial Public Class COMObjects
                 ' source gives a zero-length array, not Nothing.
                 Dim tmpKeys(info.EncryptionKeys.Length - 1) As MarshallerObjects.EncryptionKey
                 For Each key In info.EncryptionKeys
-                    ' A Nothing element makes this line fail. The error is skipped, idx still
-                    ' advances, and that slot stays Nothing.
+                    ' A Nothing element makes this line fail, and the error reaches the caller.
                     tmpKeys(idx) = New MarshallerObjects.EncryptionKey(key.KeyIdx, key.Key)
                     idx += 1
                 Next
