@@ -138,23 +138,13 @@ Public Class COMWrapper
 	End Function
 
 	Public Function GetAttachment(ByVal appTokenFrom As String, ByVal appID As COMObjects.AttachmentAppID, ByVal docType As COMObjects.AttachmentDocType, ByVal key As String, ByVal dist As String, ByVal FY As String) As Boolean Implements IAttachWrapper.GetAttachment
-		Dim wrapAppID As MarshallerObjects.AttachmentAppID
-		Dim wrapDocType As MarshallerObjects.AttachmentDocType
-
 		' The COM-facing values are converted implicitly to the service's types, so both sides
 		' must keep values that map one to one.
-		wrapAppID = appID
-		wrapDocType = docType
-		Return conNET.GetAttachment(appTokenFrom, wrapAppID, wrapDocType, key, dist, FY)
+		Return conNET.GetAttachment(appTokenFrom, appID, docType, key, dist, FY)
 	End Function
 
 	Public Function DisplayAttachment(ByVal appTokenFrom As String, ByVal appID As COMObjects.AttachmentAppID, ByVal docType As COMObjects.AttachmentDocType, ByVal key As String, ByVal dist As String, ByVal FY As String, ByVal attachmentIndex As Integer) As Boolean Implements IAttachWrapper.DisplayAttachment
-		Dim wrapAppID As MarshallerObjects.AttachmentAppID
-		Dim wrapDocType As MarshallerObjects.AttachmentDocType
-
-		wrapAppID = appID
-		wrapDocType = docType
-		Return conNET.DisplayAttachment(appTokenFrom, wrapAppID, wrapDocType, key, dist, FY, attachmentIndex)
+		Return conNET.DisplayAttachment(appTokenFrom, appID, docType, key, dist, FY, attachmentIndex)
 	End Function
 
 	Public Sub SetGlobalSocketInfo(ByVal info As COMObjects.GlobalSocketInfo) Implements IAttachWrapper.SetGlobalSocketInfo
@@ -194,8 +184,6 @@ Public Class COMWrapper
 	End Function
 
 	Public Function GetAttachmentsCount(ByVal appTokenFrom As String, ByVal appID As COMObjects.AttachmentAppID, ByVal docType As COMObjects.AttachmentDocType, ByVal key As String, ByVal dist As String, ByVal FY As String) As Integer Implements IAttachWrapper.GetAttachmentsCount
-		' Unlike GetAttachment, appID and docType are passed without local variables and rely
-		' on the same implicit conversion.
 		Return conNET.GetAttachmentsCount(appTokenFrom, appID, docType, key, dist, FY)
 	End Function
 
