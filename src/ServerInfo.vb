@@ -36,8 +36,6 @@ Partial Public Class COMObjects
         Public Overrides Function ToString() As String
             On Error Resume Next
 
-            Dim info As String
-
             Dim sb As New System.Text.StringBuilder
             With sb
                 ' Enum.GetName returns Nothing for an unnamed value, so such a value prints as an
@@ -48,8 +46,7 @@ Partial Public Class COMObjects
                 .Append(" Port: " & Me.ServerPort)
             End With
 
-            info = sb.ToString
-            Return info
+            Return sb.ToString
         End Function
 
     End Class
