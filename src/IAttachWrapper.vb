@@ -44,10 +44,6 @@ Public Interface IAttachWrapper
 	<DispId(15)> Sub CreateSocket(ByVal appToken As String, ByVal serverType As COMObjects.ServerType, ByVal serverName As COMObjects.ServerNames, Optional ByVal msg As String = "")
 	<DispId(16)> Function GetAttachmentSuperUser(ByVal appToken As String) As Boolean
 	<DispId(17)> Function GetUsersec(ByVal appToken As String, ByVal usersecKey As String) As String
-	''' <summary>
-	''' Late binding uses DispId rather than position, so 19 following 18 further down is
-	''' harmless. Moving declarations would still shift the vtable.
-	''' </summary>
 	<DispId(18)> Function GetTELTANORPathDataQCCUser(ByVal appToken As String) As String
 	<DispId(19)> Function DisplayAttachment(ByVal appTokenFrom As String, ByVal appID As COMObjects.AttachmentAppID, ByVal docType As COMObjects.AttachmentDocType, ByVal key As String, ByVal dist As String, ByVal FY As String, ByVal attachmentIndex As Integer) As Boolean
 
